@@ -52,7 +52,9 @@ Imports System.Windows.Forms
     Private Const HKEY_LICENSE_VALUE As String = "Settings"
     Private Const LIC_FILE_NAME As String = "xPortTools.TxtClient.lic"
     Private Const PRODUCT_ID As String = "XPORTTOOLS.TXTCLIENT"
-    Private Const SOURCE_ID As String = "YOUR_SOURCE_ID"
+    ' The source id fills all 24 bytes of the MACTripleDES key: Mono refuses a key whose last 8 bytes
+    ' are zero, a weak DES key.
+    Private Const SOURCE_ID As String = "YOUR_SOURCE_ID_GOES_HERE"
     Private Const MAX_RETRY_COUNT As Integer = 3
 
     Public Overloads Overrides Sub Install(ByVal stateSaver As System.Collections.IDictionary)
