@@ -83,7 +83,7 @@ Partial Class frmInputCdKey
         'btnRegister
         '
         Me.btnRegister.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.btnRegister.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.btnRegister.DialogResult = System.Windows.Forms.DialogResult.None
         Me.btnRegister.FlatStyle = System.Windows.Forms.FlatStyle.System
         Me.btnRegister.Location = New System.Drawing.Point(286, 343)
         Me.btnRegister.Name = "btnRegister"

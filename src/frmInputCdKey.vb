@@ -60,8 +60,9 @@ Public Class frmInputCdKey
 
     Private Sub btnRegister_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRegister.Click
 
-        ' Clearing the result keeps the dialog open, although the Register button carries
-        ' DialogResult.OK. Only a license that parses as XML sets OK and closes the form.
+        ' The dialog stays open: the Register button carries no DialogResult, since Mono starts
+        ' closing a modal form as soon as a button sets one. Only a license that parses as XML
+        ' sets OK and closes the form.
         Me.DialogResult = Windows.Forms.DialogResult.None
         If txtCDKey.Text.Trim.Length < 32 Then
             MessageBox.Show("Incorrect CD key input information. Please input full CD key.")

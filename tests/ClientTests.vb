@@ -30,4 +30,49 @@ Public Class ClientTests
         Assert.IsFalse(New xPortTools3().UseDefaultCredentials)
     End Sub
 
+    Private Const REFUSAL As String = "The CD key ABCD1234EF567890ABCD1234EF567890 is not valid for XPORTTOOLS.TXTCLIENT. No licence was issued."
+    Private Shared ReadOnly IDs() As String = {"0123456789ABCDEF"}
+    Private Shared ReadOnly IDs2() As String = {"2"}
+
+    <Test> Public Sub Register3ReturnsTheServiceResultAndMessage()
+        Dim message As String = "sent"
+        Assert.AreEqual("", New xPortTools3().Register3("ABCD1234EF567890ABCD1234EF567890", IDs, IDs2, "XPORTTOOLS.TXTCLIENT", False, message))
+        Assert.AreEqual(REFUSAL, message)
+    End Sub
+
+    <Test> Public Sub AsyncCallsGiveTheSameRefusal()
+        Dim client As New xPortTools3
+        Dim completed As Register3CompletedEventArgs = Nothing
+        Dim signal As New Threading.ManualResetEvent(False)
+        AddHandler client.Register3Completed, Sub(sender, e)
+                                                  completed = e
+                                                  signal.Set()
+                                              End Sub
+        client.Register3Async("ABCD1234EF567890ABCD1234EF567890", IDs, IDs2, "XPORTTOOLS.TXTCLIENT", False, "sent")
+        Assert.IsTrue(signal.WaitOne(20000))
+        Assert.AreEqual("", completed.Result)
+        Assert.AreEqual(REFUSAL, completed.lcMessage)
+
+        Dim message As String = "sent"
+        Dim pending = client.BeginRegister3("ABCD1234EF567890ABCD1234EF567890", IDs, IDs2, "XPORTTOOLS.TXTCLIENT", True, message, Nothing, Nothing)
+        Assert.AreEqual("", client.EndRegister3(pending, message))
+        Assert.AreEqual(REFUSAL, message)
+    End Sub
+
+    <Test> Public Sub UnreachableServerFailsWithItsError()
+        Dim client As New xPortTools3 With {.Proxy = New Net.WebProxy("127.0.0.1", 8099)}
+        Assert.Throws(Of Net.WebException)(Sub() client.Register3("ABCD1234EF567890ABCD1234EF567890", IDs, IDs2, "XPORTTOOLS.TXTCLIENT", False, ""))
+
+        Dim completed As Register3CompletedEventArgs = Nothing
+        Dim signal As New Threading.ManualResetEvent(False)
+        AddHandler client.Register3Completed, Sub(sender, e)
+                                                  completed = e
+                                                  signal.Set()
+                                              End Sub
+        client.Register3Async("ABCD1234EF567890ABCD1234EF567890", IDs, IDs2, "XPORTTOOLS.TXTCLIENT", False, "")
+        Assert.IsTrue(signal.WaitOne(20000))
+        Assert.IsInstanceOf(Of Net.WebException)(completed.Error)
+        Assert.Throws(Of Reflection.TargetInvocationException)(Sub() completed.Result.ToString())
+    End Sub
+
 End Class
