@@ -40,8 +40,8 @@ Public Class ClientTests
         Assert.AreEqual(REFUSAL, message)
     End Sub
 
-    <Test> Public Sub AsyncCallsGiveTheSameRefusal()
-        Dim client As New xPortTools3
+    ''' <summary>Calls Register3Async and waits for Register3Completed.</summary>
+    Private Shared Function RegisterAsync(ByVal client As xPortTools3) As Register3CompletedEventArgs
         Dim completed As Register3CompletedEventArgs = Nothing
         Dim signal As New Threading.ManualResetEvent(False)
         AddHandler client.Register3Completed, Sub(sender, e)
@@ -50,6 +50,12 @@ Public Class ClientTests
                                               End Sub
         client.Register3Async("ABCD1234EF567890ABCD1234EF567890", IDs, IDs2, "XPORTTOOLS.TXTCLIENT", False, "sent")
         Assert.IsTrue(signal.WaitOne(20000))
+        Return completed
+    End Function
+
+    <Test> Public Sub AsyncCallsGiveTheSameRefusal()
+        Dim client As New xPortTools3
+        Dim completed = RegisterAsync(client)
         Assert.AreEqual("", completed.Result)
         Assert.AreEqual(REFUSAL, completed.lcMessage)
 
@@ -63,14 +69,7 @@ Public Class ClientTests
         Dim client As New xPortTools3 With {.Proxy = New Net.WebProxy("127.0.0.1", 8099)}
         Assert.Throws(Of Net.WebException)(Sub() client.Register3("ABCD1234EF567890ABCD1234EF567890", IDs, IDs2, "XPORTTOOLS.TXTCLIENT", False, ""))
 
-        Dim completed As Register3CompletedEventArgs = Nothing
-        Dim signal As New Threading.ManualResetEvent(False)
-        AddHandler client.Register3Completed, Sub(sender, e)
-                                                  completed = e
-                                                  signal.Set()
-                                              End Sub
-        client.Register3Async("ABCD1234EF567890ABCD1234EF567890", IDs, IDs2, "XPORTTOOLS.TXTCLIENT", False, "")
-        Assert.IsTrue(signal.WaitOne(20000))
+        Dim completed = RegisterAsync(client)
         Assert.IsInstanceOf(Of Net.WebException)(completed.Error)
         Assert.Throws(Of Reflection.TargetInvocationException)(Sub() completed.Result.ToString())
     End Sub

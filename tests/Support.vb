@@ -49,29 +49,35 @@ End Class
 ' after the action, when the user then cancels it.
 Public Module DialogRunner
     Public Function Run(ByVal form As frmInputCdKey, ByVal action As Action, Optional ByRef stayedOpen As Boolean = False) As List(Of String)
+        Return Run(Sub() form.ShowDialog(), Sub(dialog) action(), stayedOpen)
+    End Function
+
+    ''' <summary>The same, for the dialog that show opens itself, as Installer1.Install does.</summary>
+    Public Function Run(ByVal show As Action, ByVal action As Action(Of frmInputCdKey), Optional ByRef stayedOpen As Boolean = False) As List(Of String)
         Dim messages As New List(Of String)
         Dim done, open As Boolean
         Dim timer As New Timer With {.Interval = 200}
         AddHandler timer.Tick, Sub()
+                                   Dim form As frmInputCdKey = Application.OpenForms.OfType(Of frmInputCdKey).FirstOrDefault()
                                    Dim box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
                                    If box IsNot Nothing Then
                                        messages.Add(Field(box, "msgbox_text"))
                                        CType(Field(box, "buttons"), Button())(0).PerformClick()
                                    ElseIf done Then
                                        timer.Stop()
-                                       open = form.Visible
+                                       open = form IsNot Nothing AndAlso form.Visible
                                        If open Then form.btnCancel.PerformClick()
-                                   ElseIf Not timer.Tag Then
+                                   ElseIf form IsNot Nothing AndAlso Not timer.Tag Then
                                        timer.Tag = True
                                        form.BeginInvoke(Sub()
-                                                            action()
+                                                            action(form)
                                                             done = True
                                                         End Sub)
                                    End If
                                End Sub
         timer.Tag = False
         timer.Start()
-        form.ShowDialog()
+        show()
         timer.Dispose()
         stayedOpen = open
         Return messages
