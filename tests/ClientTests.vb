@@ -30,14 +30,13 @@ Public Class ClientTests
         Assert.IsFalse(New xPortTools3().UseDefaultCredentials)
     End Sub
 
-    Private Const REFUSAL As String = "The CD key ABCD1234EF567890ABCD1234EF567890 is not valid for XPORTTOOLS.TXTCLIENT. No licence was issued."
     Private Shared ReadOnly IDs() As String = {"0123456789ABCDEF"}
     Private Shared ReadOnly IDs2() As String = {"2"}
 
     <Test> Public Sub Register3ReturnsTheServiceResultAndMessage()
         Dim message As String = "sent"
         Assert.AreEqual("", New xPortTools3().Register3("ABCD1234EF567890ABCD1234EF567890", IDs, IDs2, "XPORTTOOLS.TXTCLIENT", False, message))
-        Assert.AreEqual(REFUSAL, message)
+        Assert.AreEqual(LicenseServerStandIn.REFUSAL, message)
     End Sub
 
     ''' <summary>Calls Register3Async and waits for Register3Completed.</summary>
@@ -57,12 +56,12 @@ Public Class ClientTests
         Dim client As New xPortTools3
         Dim completed = RegisterAsync(client)
         Assert.AreEqual("", completed.Result)
-        Assert.AreEqual(REFUSAL, completed.lcMessage)
+        Assert.AreEqual(LicenseServerStandIn.REFUSAL, completed.lcMessage)
 
         Dim message As String = "sent"
         Dim pending = client.BeginRegister3("ABCD1234EF567890ABCD1234EF567890", IDs, IDs2, "XPORTTOOLS.TXTCLIENT", True, message, Nothing, Nothing)
         Assert.AreEqual("", client.EndRegister3(pending, message))
-        Assert.AreEqual(REFUSAL, message)
+        Assert.AreEqual(LicenseServerStandIn.REFUSAL, message)
     End Sub
 
     <Test> Public Sub UnreachableServerFailsWithItsError()

@@ -3,8 +3,6 @@ Imports NUnit.Framework
 ' Jobs 3 and 4: the CD-key dialog, registering with the licence-server stand-in.
 Public Class DialogTests
 
-    Private Const REFUSAL As String = "The CD key ABCD1234EF567890ABCD1234EF567890 is not valid for XPORTTOOLS.TXTCLIENT. No licence was issued."
-
     <Test> Public Sub FullKeyIsSentAndRefusedThenCancelClears()
         Dim dialog = NewDialog()
         Dim before As Integer = LicenseServerStandIn.Count
@@ -13,7 +11,7 @@ Public Class DialogTests
                                        dialog.txtCDKey.Text = "ABCD-1234-EF56-7890-ABCD-1234-EF56-7890"
                                        dialog.btnRegister.PerformClick()
                                    End Sub, stayedOpen)
-        CollectionAssert.AreEqual({REFUSAL}, messages)
+        CollectionAssert.AreEqual({LicenseServerStandIn.REFUSAL}, messages)
         Assert.IsTrue(stayedOpen)
         CollectionAssert.AreEqual({"Register3 http://licensing.example/xPortTools3.asmx CdKey=ABCD1234EF567890ABCD1234EF567890 IDs=0123456789ABCDEF-FEDCBA9876543210 IDs2=2-3 ProductToActivate=XPORTTOOLS.TXTCLIENT Reactivate=false"}, LicenseServerStandIn.Requests(before))
         Assert.AreEqual(DialogResult.Cancel, dialog.DialogResult)
@@ -62,7 +60,7 @@ Public Class DialogTests
 
     <Test> Public Sub RegisterGoesThroughTheProxyFields()
         Dim before As Integer = LicenseServerStandIn.Count
-        CollectionAssert.AreEqual({REFUSAL}, RegisterThroughProxy("127.0.0.1", "8080"))
+        CollectionAssert.AreEqual({LicenseServerStandIn.REFUSAL}, RegisterThroughProxy("127.0.0.1", "8080"))
         StringAssert.StartsWith("Register3 http://licensing.example/xPortTools3.asmx CdKey=ABCD1234EF567890ABCD1234EF567890", LicenseServerStandIn.Requests(before).Single())
 
         Dim messages = RegisterThroughProxy("127.0.0.1", "8099")

@@ -55,7 +55,7 @@ Public Class InstallerTests
                                dialog.txtCDKey.Text = "ABCD1234EF567890ABCD1234EF567890"
                                dialog.btnRegister.PerformClick()
                            End Sub, stayedOpen)
-        CollectionAssert.AreEqual({"The CD key ABCD1234EF567890ABCD1234EF567890 is not valid for XPORTTOOLS.TXTCLIENT. No licence was issued."}, messages)
+        CollectionAssert.AreEqual({LicenseServerStandIn.REFUSAL}, messages)
         Assert.IsTrue(stayedOpen)
         Dim sent = Text.RegularExpressions.Regex.Match(LicenseServerStandIn.Requests(before).Single(), "CdKey=ABCD1234EF567890ABCD1234EF567890 IDs=([0-9A-F]{16}(?:-[0-9A-F]{16})*) IDs2=([123](?:-[123])*) ProductToActivate=XPORTTOOLS.TXTCLIENT Reactivate=false$")
         Assert.IsTrue(sent.Success)

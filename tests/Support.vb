@@ -5,6 +5,8 @@ Imports CustomAction_Installer
 ' Starts the licence-server stand-in on port 8080 for every test; the README's test command points
 ' the client at it with http_proxy.
 <SetUpFixture> Public Class LicenseServerStandIn
+    ''' <summary>What the stand-in answers for the key ABCD1234EF567890ABCD1234EF567890, the tests' full key.</summary>
+    Public Const REFUSAL As String = "The CD key ABCD1234EF567890ABCD1234EF567890 is not valid for XPORTTOOLS.TXTCLIENT. No licence was issued."
     Private Shared server As Process
     Private Shared ReadOnly received As New List(Of String)
 
