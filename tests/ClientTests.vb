@@ -1,7 +1,7 @@
 Imports NUnit.Framework
 Imports CustomAction_Installer.org.mvps.xport
 
-' Job 5: the public SOAP client.
+' The public SOAP client.
 Public Class ClientTests
 
     Private Shared Function WithServiceUrl(ByVal url As String) As xPortTools3

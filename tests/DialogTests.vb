@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-' Jobs 3 and 4: the CD-key dialog, registering with the licence-server stand-in.
+' The CD-key dialog, registering with the licence-server stand-in.
 Public Class DialogTests
 
     <Test> Public Sub FullKeyIsSentAndRefusedThenCancelClears()

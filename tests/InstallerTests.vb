@@ -6,7 +6,7 @@ Imports Microsoft.Win32
 Imports NUnit.Framework
 Imports CustomAction_Installer
 
-' Jobs 1 and 2: Installer1, as the installer host calls it.
+' Installer1, as the installer host calls it.
 Public Class InstallerTests
 
     Private Shared Function InvokePrivate(ByVal name As String, ByVal ParamArray args() As Object) As Object
