@@ -106,7 +106,7 @@ Imports System.Windows.Forms
             Dim lcCanWrite As Boolean = True
             If lcCanWrite Then
                 ' False means an existing licence file is overwritten.
-                Dim outFile As New StreamWriter(targetPath & "\xPortTools.TxtClient.lic", False)
+                Dim outFile As New StreamWriter(targetPath & "\" & LIC_FILE_NAME, False)
                 aXmlLicenseDoc.Save(outFile)
                 outFile.Flush()
                 outFile.Close()
@@ -366,7 +366,7 @@ Imports System.Windows.Forms
                     If info.DirectoryName.EndsWith("Uninstall") Then
                         licPath = info.DirectoryName.Substring(0, info.DirectoryName.Length - 9) & LIC_FILE_NAME
                     Else
-                        licPath = info.DirectoryName & "\xPortTools.TxtClient.lic"
+                        licPath = info.DirectoryName & "\" & LIC_FILE_NAME
                     End If
                     info = Nothing
                     info = New System.IO.FileInfo(licPath)
