@@ -102,15 +102,11 @@ Imports System.Windows.Forms
             Throw New InstallException(ex.Message)
         End Try
         If targetPath <> String.Empty Then
-            Dim lic As New FileInfo(targetPath & LIC_FILE_NAME)
-            Dim lcCanWrite As Boolean = True
-            If lcCanWrite Then
-                ' False means an existing licence file is overwritten.
-                Dim outFile As New StreamWriter(targetPath & "\" & LIC_FILE_NAME, False)
-                aXmlLicenseDoc.Save(outFile)
-                outFile.Flush()
-                outFile.Close()
-            End If
+            ' False means an existing licence file is overwritten.
+            Dim outFile As New StreamWriter(targetPath & "\" & LIC_FILE_NAME, False)
+            aXmlLicenseDoc.Save(outFile)
+            outFile.Flush()
+            outFile.Close()
             MessageBox.Show("Registration process completed successfully! Please check " & targetPath & "\Samples folder for examples how to use component.", ".NET txtReader for Text Files Registration", MessageBoxButtons.OK)
         End If
     End Sub
@@ -121,7 +117,6 @@ Imports System.Windows.Forms
     ''' message when the document is Nothing. Registry errors propagate as exceptions.
     ''' </summary>
     Private Function InstallLicense(ByVal licenseFile As XmlDocument, ByVal subKeyName As String, ByVal valueName As String) As String
-        Dim lc As New System.Text.StringBuilder(1024)
         Dim lcRegPrm As System.Security.Permissions.RegistryPermission
         Dim lcRegKey As Microsoft.Win32.RegistryKey
         Try
@@ -368,7 +363,6 @@ Imports System.Windows.Forms
                     Else
                         licPath = info.DirectoryName & "\" & LIC_FILE_NAME
                     End If
-                    info = Nothing
                     info = New System.IO.FileInfo(licPath)
                     If info.Exists Then
                         info.Delete()
