@@ -57,7 +57,7 @@ Public Module DialogRunner
     ''' <summary>The same, for the dialog that show opens itself, as Installer1.Install does.</summary>
     Public Function Run(ByVal show As Action, ByVal action As Action(Of frmInputCdKey), Optional ByRef stayedOpen As Boolean = False) As List(Of String)
         Dim messages As New List(Of String)
-        Dim done, open As Boolean
+        Dim done, open, started As Boolean
         Dim timer As New Timer With {.Interval = 200}
         AddHandler timer.Tick, Sub()
                                    Dim form As frmInputCdKey = Application.OpenForms.OfType(Of frmInputCdKey).FirstOrDefault()
@@ -69,15 +69,14 @@ Public Module DialogRunner
                                        timer.Stop()
                                        open = form IsNot Nothing AndAlso form.Visible
                                        If open Then form.btnCancel.PerformClick()
-                                   ElseIf form IsNot Nothing AndAlso Not timer.Tag Then
-                                       timer.Tag = True
+                                   ElseIf form IsNot Nothing AndAlso Not started Then
+                                       started = True
                                        form.BeginInvoke(Sub()
                                                             action(form)
                                                             done = True
                                                         End Sub)
                                    End If
                                End Sub
-        timer.Tag = False
         timer.Start()
         show()
         timer.Dispose()
